@@ -38,6 +38,7 @@ namespace GangDemo.Tests
             form.Close();
             form.Dispose();
             Directory.Delete(card, true);
+            File.Delete(card + ".prj");
         }
 
         T Get<T>(string name) where T : Control { return (T)form.Controls.Find(name, true)[0]; }
@@ -281,14 +282,14 @@ namespace GangDemo.Tests
         [Fact]
         public void FileUpCopiesTheChosenFileToTheCard()
         {
-            string local = Path.Combine(Path.GetTempPath(), "gamma.prj");
+            string local = card + ".prj";
             File.WriteAllText(local, "Flash=00112233\r\n");
             Press(3);
             Answer("Open", local);
             Click("btnDownloadFile");
-            AssertInOrder("DownloadAFile in progress", "DownloadAFile Channel: 0 -> Result: resOk", "Place: 2 -> gamma.prj");
-            Assert.Contains("gamma.prj", Files.Items.Cast<string>());
-            Assert.Equal(File.ReadAllText(local), File.ReadAllText(Path.Combine(card, "gamma.prj")));
+            AssertInOrder("DownloadAFile in progress", "DownloadAFile Channel: 0 -> Result: resOk", "Place: 2 -> " + Path.GetFileName(local));
+            Assert.Contains(Path.GetFileName(local), Files.Items.Cast<string>());
+            Assert.Equal(File.ReadAllText(local), File.ReadAllText(Path.Combine(card, Path.GetFileName(local))));
         }
 
         [Fact]

@@ -27,6 +27,7 @@ Public Class FormTests
     form.Close()
     form.Dispose()
     Directory.Delete(card, True)
+    File.Delete(card + ".prj")
   End Sub
 
   Private Function [Get](ByVal name As String) As Control
@@ -262,14 +263,14 @@ Public Class FormTests
 
   <Fact>
   Public Sub FileUpCopiesTheChosenFileToTheCard()
-    Dim local As String = Path.Combine(Path.GetTempPath(), "gamma.prj")
+    Dim local As String = card + ".prj"
     File.WriteAllText(local, "Flash=00112233" + vbCrLf)
     Press(3)
     Answer("Open", local)
     Click("btnDownloadFile")
-    AssertInOrder("DownloadAFile in progress", "DownloadAFile Channel: 0 -> Result: resOk", "Place: 2 -> gamma.prj")
-    Assert.Contains("gamma.prj", Files.Items.Cast(Of String)())
-    Assert.Equal(File.ReadAllText(local), File.ReadAllText(Path.Combine(card, "gamma.prj")))
+    AssertInOrder("DownloadAFile in progress", "DownloadAFile Channel: 0 -> Result: resOk", "Place: 2 -> " + Path.GetFileName(local))
+    Assert.Contains(Path.GetFileName(local), Files.Items.Cast(Of String)())
+    Assert.Equal(File.ReadAllText(local), File.ReadAllText(Path.Combine(card, Path.GetFileName(local))))
   End Sub
 
   <Fact>
