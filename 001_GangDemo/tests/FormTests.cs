@@ -114,13 +114,6 @@ namespace GangDemo.Tests
                 at = WaitFor(part, at) + part.Length;
         }
 
-        [Fact]
-        public void StartDisablesEveryButtonButRestartAll()
-        {
-            foreach (Button b in AllButtons(form))
-                Assert.Equal(b.Name == "btnAbortAll", b.Enabled);
-        }
-
         static System.Collections.Generic.IEnumerable<Button> AllButtons(Control parent)
         {
             foreach (Control c in parent.Controls)
@@ -128,6 +121,13 @@ namespace GangDemo.Tests
                 if (c is Button) yield return (Button)c;
                 foreach (Button b in AllButtons(c)) yield return b;
             }
+        }
+
+        [Fact]
+        public void StartDisablesEveryButtonButRestartAll()
+        {
+            foreach (Button b in AllButtons(form))
+                Assert.Equal(b.Name == "btnAbortAll", b.Enabled);
         }
 
         [Fact]
