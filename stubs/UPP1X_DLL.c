@@ -34,20 +34,20 @@ enum { resOk = 1, progDone = 2, progFound = 4, progIdle = 7, eraChip = 15, prgFl
 #define PROG_ID "PRG-0001"
 
 static const char FUSE_KEYS[] = "LFHEIJK0123";
+#define FUSES (int)(sizeof FUSE_KEYS - 1)
 
 static unsigned char chip_flash[FLASH_SIZE];
-static unsigned char chip_fuse[11];
+static unsigned char chip_fuse[FUSES];
 
 static struct {
     int open;
     unsigned char flash[FLASH_SIZE];
     int len;
-    int fuse[11];   /* -1 where the project gives none */
+    int fuse[FUSES];   /* -1 where the project gives none */
 } proj;
 
 static int state;       /* the step a running cycle is in, 0 when none runs */
 static int calls;       /* calls answered in that step */
-static int step_len;
 static int cycle_no;
 
 __attribute__((constructor)) static void power_up(void)
@@ -136,7 +136,7 @@ static int load_project(FILE *f)
     int res = resOk;
     memset(proj.flash, 0xFF, sizeof proj.flash);
     proj.len = 0;
-    for (int i = 0; i < 11; i++)
+    for (int i = 0; i < FUSES; i++)
         proj.fuse[i] = -1;
     while (res == resOk && getline(&line, &cap, f) >= 0) {
         int kind = split_line(line, &value);
@@ -324,7 +324,6 @@ static void start_cycle(int first, const char *what, int *result, char *resStrin
     }
     state = first;
     calls = 0;
-    step_len = 1 + proj.len / 256;
     cycle_no++;
     reply(resString, LINE_SIZE, result, resOk, "%s started, cycle %d", what, cycle_no);
 }
@@ -349,7 +348,7 @@ static int first_difference(void)
     return -1;
 }
 
-/* Walks the running cycle one call further; each step lasts step_len calls. */
+/* Walks the running cycle one call further; each step lasts 1 + flash bytes / 256 calls. */
 void GetProgStatus(int channel, int *result, char *resString)
 {
     (void)channel;
@@ -361,7 +360,7 @@ void GetProgStatus(int channel, int *result, char *resString)
         memset(chip_flash, 0xFF, sizeof chip_flash);
     if (calls == 0 && state == prgFlash) {
         memcpy(chip_flash, proj.flash, sizeof chip_flash);
-        for (int i = 0; i < 11; i++)
+        for (int i = 0; i < FUSES; i++)
             if (proj.fuse[i] >= 0)
                 chip_fuse[i] = (unsigned char)proj.fuse[i];
     }
@@ -374,7 +373,7 @@ void GetProgStatus(int channel, int *result, char *resString)
     }
     if (state == progDone || state == VerifyErr)
         state = 0;
-    else if (++calls >= step_len) {
+    else if (++calls >= 1 + proj.len / 256) {
         calls = 0;
         state = state == eraChip ? prgFlash
               : state == prgFlash ? verifyFlash
