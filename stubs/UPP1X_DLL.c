@@ -365,11 +365,11 @@ void GetProgStatus(int channel, int *result, char *resString)
                 chip_fuse[i] = (unsigned char)proj.fuse[i];
     }
     switch (state) {
-    case eraChip: reply(resString, LINE_SIZE, result, state, "cycle %d: erase chip", cycle_no); break;
-    case prgFlash: reply(resString, LINE_SIZE, result, state, "cycle %d: program %d bytes", cycle_no, proj.len); break;
-    case verifyFlash: reply(resString, LINE_SIZE, result, state, "cycle %d: verify flash", cycle_no); break;
-    case progDone: reply(resString, LINE_SIZE, result, state, "cycle %d: done", cycle_no); break;
-    default: reply(resString, LINE_SIZE, result, state, "cycle %d: differs at 0x%04X", cycle_no, first_difference());
+    case eraChip: reply(resString, LINE_SIZE, result, state, "erase chip"); break;
+    case prgFlash: reply(resString, LINE_SIZE, result, state, "program %d bytes", proj.len); break;
+    case verifyFlash: reply(resString, LINE_SIZE, result, state, "verify flash"); break;
+    case progDone: reply(resString, LINE_SIZE, result, state, "done"); break;
+    default: reply(resString, LINE_SIZE, result, state, "differs at 0x%04X", first_difference());
     }
     if (state == progDone || state == VerifyErr)
         state = 0;
