@@ -1,7 +1,7 @@
 /*
  * Stand-in for the two kernel32 calls the forms make, built as libkernel32.so so that
  * Mono finds it beside both programs: Beep makes no sound, GetTickCount gives the
- * milliseconds of a monotonic clock.
+ * milliseconds of a monotonic clock as a 32-bit DWORD.
  */
 #include <time.h>
 
@@ -12,9 +12,9 @@ int Beep(int Frequenz, int Dauer)
     return 1;
 }
 
-long long GetTickCount(void)
+unsigned int GetTickCount(void)
 {
     struct timespec ts;
     clock_gettime(CLOCK_MONOTONIC, &ts);
-    return ts.tv_sec * 1000LL + ts.tv_nsec / 1000000;
+    return (unsigned int)(ts.tv_sec * 1000LL + ts.tv_nsec / 1000000);
 }

@@ -127,7 +127,7 @@ namespace GangDemo
     private static extern void DownOverBlockU(int channel, IntPtr PData, int Adr, int Count, ref prgResult result, StringBuilder resString);
     [DllImport("kernel32.dll")]
     public static extern bool Beep(int Frequenz, int Dauer);
-    [DllImport("kernel32.dll")] private static extern long GetTickCount();
+    [DllImport("kernel32.dll")] private static extern uint GetTickCount();
 	/// <summary>
 	/// Splits a native multi-line reply on CR and LF, so CRLF pairs and blank lines produce no
 	/// tokens; a null reply gives zero tokens.
