@@ -426,12 +426,13 @@ namespace GangDemo
       StringBuilder progResult = new StringBuilder(100);
 	  GetTargVolt(0, ref Voltage, ref result, progResult);
 	  resStr = progResult.ToString();
-	  // Integer division drops the fraction: 330 gives 3, 99 gives 0.
+	  // Voltage is in hundredths of a volt: 330 gives 3.3.
 	  if (Voltage != 0) 
-	    outStr = Convert.ToString(Voltage / 100) + " Volt "; 
+	    outStr = Convert.ToString(Voltage / 100.0) + " Volt "; 
 	  else
 		outStr = "0.0 Volt ";
 	   Memo.AppendText("GetTargVolt Channel: 0 , -> Result: " + result + ", Message: " + resStr + " Volt\r\n");
+	   statusBar.Items[0].Text = outStr;
 	  }
 	
 	private void btnEraseDevice_Click(object sender, EventArgs e)

@@ -210,6 +210,7 @@ namespace GangDemo.Tests
             Press(3);
             Click("btnTargetVoltage");
             WaitFor("GetTargVolt Channel: 0 , -> Result: resOk, Message: 3.30 Volt");
+            Assert.Equal("3.3 Volt ", Status);
         }
 
         [Fact]
