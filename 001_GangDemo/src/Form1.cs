@@ -184,7 +184,7 @@ namespace GangDemo
     bool FileIsOpen = false;
     /// <summary>
     /// Holds the previous status message between ticks so an unchanged status is printed only as a
-    /// progress mark; it starts as "." so the first real message is shown in full.
+    /// progress mark; each run starts it as "." so its first real message is shown in full.
     /// </summary>
     string strLast = ".";
     chState cStatus = chState.cIdle;
@@ -461,6 +461,7 @@ namespace GangDemo
             if (result == prgResult.resOk)
             {
                 StartTime = GetTickCount();
+                strLast = ".";
                 cStatus = chState.cProg;
                 TimerProgStatus.Enabled = true;
             }
@@ -495,6 +496,7 @@ namespace GangDemo
         {
             // Start time for the elapsed seconds printed when progDone is seen.
             StartTime = GetTickCount();
+            strLast = ".";
             cStatus = chState.cProg;
             TimerProgStatus.Enabled = true;
         }

@@ -2,6 +2,8 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Runtime.InteropServices;
+using System.Text;
 using System.Threading;
 using System.Windows.Forms;
 using Xunit;
@@ -14,6 +16,9 @@ namespace GangDemo.Tests
     /// </summary>
     public class FormTests : IDisposable
     {
+        [DllImport("UPP1X_DLL.dll")]
+        static extern void GetProgStatus(int channel, ref int result, StringBuilder resString);
+
         static readonly string[] Sequence = { "btnAbortAll", "btnGetProgIDs", "btnInitChannel", "btnGetFiles", "btnOpenAFile" };
         readonly Form1 form = new Form1();
         readonly string card = Path.Combine(Path.GetTempPath(), "card-" + Guid.NewGuid().ToString("N"));
@@ -362,7 +367,7 @@ namespace GangDemo.Tests
             Press(5);
             Click("btnEraseDevice");
             Click("btnVerifyAll");
-            WaitFor(">Error<");
+            int error = WaitFor(">Error<");
             string log = Log;
             for (int i = 0; i < 40; i++)
             {
@@ -371,6 +376,12 @@ namespace GangDemo.Tests
             }
             Assert.Equal(log, Log);
             Assert.True(Enabled("btnVerifyAll"));
+
+            // The programmer reaches the same error again before the next verify's first poll.
+            Click("btnVerifyAll");
+            int status = 0;
+            GetProgStatus(0, ref status, new StringBuilder(100));
+            WaitFor(">Error<", error + 1);
         }
     }
 }
