@@ -476,12 +476,17 @@ namespace GangDemo
       StringBuilder progResult = new StringBuilder(100);
 	  if (FileIsOpen)
 	  { if (cbDownOverFlash.Checked) 
-		{ int addr = Convert.ToInt32(edDownOverFlash.Text); 
+		{ int addr;
+		  if (!int.TryParse(edDownOverFlash.Text, out addr))
+		  {  Memo.AppendText("ProgDevice DownOverBlockF Addr: '" + edDownOverFlash.Text + "' ERROR : no number !!\r\n");
+		     return;
+		  }
 		  DwnStr = edSerial.Text;
           IntPtr DownPointer = Marshal.StringToHGlobalAnsi(DwnStr);
 		  // Count is the character count, which equals the byte count of the ANSI copy for
 		  // single-byte text: "12345678" sends 8 bytes.
 		  DownOverBlockF(0, DownPointer, addr, DwnStr.Length, ref result, progResult);
+		  Marshal.FreeHGlobal(DownPointer);
 		  resStr = progResult.ToString();
 		  Memo.AppendText("ProgDevice DownOverBlockF is set : 0 -> Result: " + result + ", Message: " + resStr + "\r\n");
 		  // The patch has to be accepted before ProgDevice starts, otherwise the chip would be
