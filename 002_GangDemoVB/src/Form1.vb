@@ -474,6 +474,7 @@ Partial Public Class Form1
     End If
     Memo.AppendText("GetTargVolt Channel: 0 , -> Result: " + result.ToString + ", Message: " + strResult + " Volt")
     Memo.AppendText(vbCrLf)
+    statusBar.Items(0).Text = StrVolt
   End Sub
 
   Private Sub DoVerifyDevice()

@@ -198,6 +198,7 @@ Public Class FormTests
     Press(3)
     Click("btnTargetVoltage")
     WaitFor("GetTargVolt Channel: 0 , -> Result: resOk, Message: 3.30")
+    Assert.Equal("3.3 Volt ", Status)
   End Sub
 
   <Fact>
