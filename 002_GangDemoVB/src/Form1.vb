@@ -495,6 +495,7 @@ Partial Public Class Form1
       If result = tprgResult.resOk Then
         ' The timer only separates idle from non-idle, so a verify run is polled the same way as a
         ' programming run.
+        strLast = ""
         cStatus = chState.cProg
         TimerProgStatus.Enabled = True
       End If
@@ -540,6 +541,7 @@ Partial Public Class Form1
       StartTime = GetTickCount()
       Memo.AppendText(vbCrLf)
       If result = tprgResult.resOk Then
+        strLast = ""
         cStatus = chState.cProg
         TimerProgStatus.Enabled = True
       End If
@@ -746,8 +748,8 @@ Partial Public Class Form1
         strResult = rString.ToString
 
         ' Only a status text that differs from the previous one is logged; a repeat prints "*" as
-        ' a progress mark. strLast keeps its value across ticks and across operations, so a first
-        ' status equal to the last one seen before shows only as "*".
+        ' a progress mark. strLast keeps its value across ticks and is cleared when an operation
+        ' starts, so its first status is always shown.
         If strLast <> strResult Then
           strLast = strResult
 

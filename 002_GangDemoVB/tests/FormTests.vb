@@ -5,6 +5,8 @@
 Public Class FormTests
   Implements IDisposable
 
+  Private Declare Sub GetProgStatus Lib "UPP1X_DLL.dll" (ByVal channel As Int32, ByRef result As Int32, ByVal resString As String)
+
   Private Shared ReadOnly Sequence As String() = {"btnAbortAll", "btnGetProgIDs", "btnInitChannel", "btnGetFiles", "btnOpenAFile"}
   Private ReadOnly form As New GangDemoVB.Form1()
   Private ReadOnly card As String = Path.Combine(Path.GetTempPath(), "vbcard-" + Guid.NewGuid().ToString("N"))
@@ -211,6 +213,14 @@ Public Class FormTests
                   ">done< :) ", " sec.", "ReleaseTarget Channel: 0-> Result: resOk")
     Assert.Equal(" programming finished", Status)
     Assert.True([Get]("btnVerifyAll").Enabled)
+
+    ' The programmer runs the next cycle to its end before the first poll.
+    Dim done As Integer = WaitFor(">done<")
+    Click("btnProgDevice")
+    For i As Integer = 1 To 9
+      GetProgStatus(0, 0, Space(100))
+    Next
+    WaitFor(">done<", done + 1)
   End Sub
 
   <Fact>
@@ -326,7 +336,7 @@ Public Class FormTests
     Press(5)
     Click("btnEraseDevice")
     Click("btnVerifyAll")
-    WaitFor(">Error<")
+    Dim errorAt As Integer = WaitFor(">Error<")
     Dim seen As String = Log
     For i As Integer = 1 To 40
       Application.DoEvents()
@@ -334,5 +344,10 @@ Public Class FormTests
     Next
     Assert.Equal(seen, Log)
     Assert.True([Get]("btnVerifyAll").Enabled)
+
+    ' The programmer reaches the same error again before the next verify's first poll.
+    Click("btnVerifyAll")
+    GetProgStatus(0, 0, Space(100))
+    WaitFor(">Error<", errorAt + 1)
   End Sub
 End Class
