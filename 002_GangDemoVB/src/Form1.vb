@@ -527,7 +527,9 @@ Partial Public Class Form1
         ' Count is the character count of the serial text. It equals the byte count written by
         ' StringToHGlobalAnsi only for single-byte ANSI characters: "12345678" patches 8 bytes
         ' starting at baddr.
-        DownOverBlockF(0, Marshal.StringToHGlobalAnsi(sDwnload), baddr, sDwnload.Length, result, rString)
+        Dim pDwnload As IntPtr = Marshal.StringToHGlobalAnsi(sDwnload)
+        DownOverBlockF(0, pDwnload, baddr, sDwnload.Length, result, rString)
+        Marshal.FreeHGlobal(pDwnload)
         strResult = rString.ToString
         Memo.AppendText("ProgDevice DownOverBlockF is set : 0 -> Result: " + result.ToString + ", Message: " + strResult + vbCrLf)
         ' When the patch fails, ProgDevice is never called, so no chip is programmed without its
