@@ -109,13 +109,13 @@ Partial Public Class Form1
   Public Declare Sub GetFuses Lib "UPP1X_DLL.dll" (ByVal channel As Int32, ByVal selfuse As Char, ByRef fuse As Int32, ByRef result As tprgResult, ByVal resString As String)
 
   ''' <summary>
-  ''' PData points to Count bytes placed at address ByValAdr of the opened project's data.
+  ''' PData points to Count bytes placed at address Adr of the opened project's data.
   ''' </summary>
-  Public Declare Sub DownOverBlockF Lib "UPP1X_DLL.dll" (ByVal channel As Int32, ByVal PData As System.IntPtr, ByVal ByValAdr As Int32, ByVal Count As Int32, ByRef result As tprgResult, ByVal resString As String)
+  Public Declare Sub DownOverBlockF Lib "UPP1X_DLL.dll" (ByVal channel As Int32, ByVal PData As System.IntPtr, ByVal Adr As Int32, ByVal Count As Int32, ByRef result As tprgResult, ByVal resString As String)
 
-  Public Declare Sub DownOverBlockE Lib "UPP1X_DLL.dll" (ByVal channel As Int32, ByVal PData As System.IntPtr, ByVal ByValAdr As Int32, ByVal Count As Int32, ByRef result As tprgResult, ByVal resString As String)
+  Public Declare Sub DownOverBlockE Lib "UPP1X_DLL.dll" (ByVal channel As Int32, ByVal PData As System.IntPtr, ByVal Adr As Int32, ByVal Count As Int32, ByRef result As tprgResult, ByVal resString As String)
 
-  Public Declare Sub DownOverBlockU Lib "UPP1X_DLL.dll" (ByVal channel As Int32, ByVal PData As System.IntPtr, ByVal ByValAdr As Int32, ByVal Count As Int32, ByRef result As tprgResult, ByVal resString As String)
+  Public Declare Sub DownOverBlockU Lib "UPP1X_DLL.dll" (ByVal channel As Int32, ByVal PData As System.IntPtr, ByVal Adr As Int32, ByVal Count As Int32, ByRef result As tprgResult, ByVal resString As String)
 
 
 #End Region
