@@ -146,8 +146,6 @@ Partial Public Class Form1
   Private cStatus As chState = chState.cIdle
   Private SelectedFile As String = ""
   Private strLast As String = ""
-  Private str As String = ""
-  Private lIndex As Int32 = 0
   Private StartTime As Long
   Private EndTime As Long
 #End Region
@@ -250,8 +248,6 @@ Partial Public Class Form1
 
     ' Auxiliary variables
     Dim i As Integer = 0 'indexes
-    Dim strResult As String = "" ' receives the result as string
-    Dim strToken As String = " " 'used for parsing strings
     Dim hasDyn As Boolean = False
     Dim Splitted As String() 'works with StringSplit function
     ' The DLL reply is read back from this buffer, so it is filled to 500 characters beforehand.
@@ -637,8 +633,6 @@ Partial Public Class Form1
   Private Sub btnGetProjParams_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGetProjParams.Click
 
     Dim result As tprgResult
-    Dim strResult As String = ""
-    Dim str As String = ""
     Dim rString As String = Space(256)
     Dim strBuf As String = "" ' size must be aligned to 'rstring
     Dim i As Integer = 0
@@ -835,7 +829,6 @@ Partial Public Class Form1
     If count >= ProgrammersFound Then
       TimerProgStatus.Enabled = False
       GroupBox2.Enabled = True
-      str = ""
     End If
 
   End Sub
