@@ -603,9 +603,9 @@ namespace GangDemo
 	private void DoGetFuses()
 	{ prgResult result = prgResult.resNone; 
 	  // 255 is what is shown for any fuse the call leaves unwritten, so it appears as 0xFF.
-	  int fuse0 = 255; int fuse1 = 255; int fuse2 = 255; int fuse3 = 255; 
-	  int fuse4 = 255; int fuse5 = 255; int fuse6 = 255; int fuse7 = 255; 
-  	  int fuse8 = 255; int fuse9 = 255; int fuse10 = 255;
+	  int lockbits = 255; int fuse0 = 255; int fuse1 = 255; int fuse2 = 255; 
+	  int fuse3 = 255; int fuse4 = 255; int fuse5 = 255; int cal0 = 255; 
+  	  int cal1 = 255; int cal2 = 255; int cal3 = 255;
 	  string resStr = " ";
 
       statusBar.Items[0].Text = "";
@@ -615,34 +615,34 @@ namespace GangDemo
 		Cursor.Current = Cursors.WaitCursor;
 		try
 	    {	
-	        GetFuses(0, 'L', ref fuse0, ref result, progResult);
+	        GetFuses(0, 'L', ref lockbits, ref result, progResult);
 		    resStr = progResult.ToString();
 		    // Only this first reply is logged; later calls overwrite result and the message
 		    // unread.
 		    Memo.AppendText("GetFuse Channel: 0-> Result: " + result + ", Message: " + resStr + "    , Atmel fuse notation  enabled = 0, disabled = 1 \r\n");
 		    // Selector order must match the labels below: L is Lockbits, F, H, E, I, J, K are
 		    // Fuse0 to Fuse5, and '0' to '3' are Cal0 to Cal3.
-		    GetFuses(0, 'F', ref fuse1, ref result, progResult);
-		    GetFuses(0, 'H', ref fuse2, ref result, progResult);
-		    GetFuses(0, 'E', ref fuse3, ref result, progResult);
-		    GetFuses(0, 'I', ref fuse4, ref result, progResult);
-		    GetFuses(0, 'J', ref fuse5, ref result, progResult);
-		    GetFuses(0, 'K', ref fuse6, ref result, progResult);
-		    GetFuses(0, '0', ref fuse7, ref result, progResult);
-		    GetFuses(0, '1', ref fuse8, ref result, progResult);
-		    GetFuses(0, '2', ref fuse9, ref result, progResult);
-		    GetFuses(0, '3', ref fuse10, ref result, progResult);
-		    Memo.AppendText("   Lockbits\t : 0x" + fuse0.ToString("X2") + "\r\n");
-		    Memo.AppendText("   Fuse0\t\t : 0x" + fuse1.ToString("X2") + "\r\n");
-		    Memo.AppendText("   Fuse1\t\t : 0x" + fuse2.ToString("X2") + "\r\n");
-		    Memo.AppendText("   Fuse2\t\t : 0x" + fuse3.ToString("X2") + "\r\n");
-		    Memo.AppendText("   Fuse3\t\t : 0x" + fuse4.ToString("X2") + "\r\n");
-		    Memo.AppendText("   Fuse4\t\t : 0x" + fuse5.ToString("X2") + "\r\n");
-		    Memo.AppendText("   Fuse5\t\t : 0x" + fuse6.ToString("X2") + "\r\n");
-		    Memo.AppendText("   Cal0\t\t : 0x" + fuse7.ToString("X2") + "\r\n");
-		    Memo.AppendText("   Cal1\t\t : 0x" + fuse8.ToString("X2") + "\r\n");
-		    Memo.AppendText("   Cal2\t\t : 0x" + fuse9.ToString("X2") + "\r\n");
-		    Memo.AppendText("   Cal3\t\t : 0x" + fuse10.ToString("X2") + "\r\n");
+		    GetFuses(0, 'F', ref fuse0, ref result, progResult);
+		    GetFuses(0, 'H', ref fuse1, ref result, progResult);
+		    GetFuses(0, 'E', ref fuse2, ref result, progResult);
+		    GetFuses(0, 'I', ref fuse3, ref result, progResult);
+		    GetFuses(0, 'J', ref fuse4, ref result, progResult);
+		    GetFuses(0, 'K', ref fuse5, ref result, progResult);
+		    GetFuses(0, '0', ref cal0, ref result, progResult);
+		    GetFuses(0, '1', ref cal1, ref result, progResult);
+		    GetFuses(0, '2', ref cal2, ref result, progResult);
+		    GetFuses(0, '3', ref cal3, ref result, progResult);
+		    Memo.AppendText("   Lockbits\t : 0x" + lockbits.ToString("X2") + "\r\n");
+		    Memo.AppendText("   Fuse0\t\t : 0x" + fuse0.ToString("X2") + "\r\n");
+		    Memo.AppendText("   Fuse1\t\t : 0x" + fuse1.ToString("X2") + "\r\n");
+		    Memo.AppendText("   Fuse2\t\t : 0x" + fuse2.ToString("X2") + "\r\n");
+		    Memo.AppendText("   Fuse3\t\t : 0x" + fuse3.ToString("X2") + "\r\n");
+		    Memo.AppendText("   Fuse4\t\t : 0x" + fuse4.ToString("X2") + "\r\n");
+		    Memo.AppendText("   Fuse5\t\t : 0x" + fuse5.ToString("X2") + "\r\n");
+		    Memo.AppendText("   Cal0\t\t : 0x" + cal0.ToString("X2") + "\r\n");
+		    Memo.AppendText("   Cal1\t\t : 0x" + cal1.ToString("X2") + "\r\n");
+		    Memo.AppendText("   Cal2\t\t : 0x" + cal2.ToString("X2") + "\r\n");
+		    Memo.AppendText("   Cal3\t\t : 0x" + cal3.ToString("X2") + "\r\n");
 		}
         finally
 		{
