@@ -137,7 +137,7 @@ namespace GangDemo
 	    private string m_TotalStr;
 	    private string[] m_SplittedStr;
 	    private int m_Index;
-        private char [] delimiters = {(char)0x0D, (char)0x0A};
+        private char [] delimiters = {'\r', '\n'};
 	    public Tokenizer(string str)
 		{
 		    m_TotalStr =  str;
